@@ -2271,7 +2271,7 @@ Public Class rFactorSLMain
             MessageBox.Show("Required file `MySql.Data.dll` is missing.", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Else
             Dim dllInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo("MySql.Data.dll")
-            If dllInfo.FileVersion <> "6.6.5.0" Then
+            If dllInfo.FileVersion <> "8.0.31.0" Then
                 UtilCheckRequiredFiles = False
                 MessageBox.Show("Required file `MySql.Data.dll` has a wrong file version number.", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
@@ -2367,6 +2367,11 @@ Public Class rFactorSLMain
         Try
             psi = New ProcessStartInfo()
             psi.FileName = CurrentPath & DSC & APP_LOG_FILE
+            ' Mono's shell execute does not hand a document to the desktop's opener, so it is named.
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                psi.Arguments = """" & psi.FileName & """"
+                psi.FileName = "xdg-open"
+            End If
             System.Diagnostics.Process.Start(psi)
         Catch ex As Exception
             WriteLogFile("e", "{ShowLog} " & ex.Message)

@@ -50,7 +50,7 @@ Public Class rFactorSLTrackData
     Private Sub buttonLoad_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttonLoad.Click
         ' Text is used instead of the selection, so a typed name also works; the placeholder entry
         ' matches no file, so the load silently does nothing.
-        If My.Computer.FileSystem.FileExists("TrackData\" & comboboxAIWFiles.Text) = False Then
+        If My.Computer.FileSystem.FileExists("TrackData" & rFactorSLMain.DSC & comboboxAIWFiles.Text) = False Then
             Exit Sub
         End If
         If (rFactorSLMain.UtilLoadTrackData(comboboxAIWFiles.Text)) Then

@@ -46,8 +46,8 @@ Public Module Harness
     End Sub
 
     ''' <summary>
-    ''' One UI thread for all tests, as the program has one: Mono's WinForms keeps marshalling to
-    ''' the thread that first used it.
+    ''' One UI thread serves all tests, as the program has one: under Mono, forms on a later thread
+    ''' no longer got the worker's calls once an earlier UI thread had ended.
     ''' </summary>
     Private ReadOnly UiWork As BlockingCollection(Of Action) = StartUiThread()
 

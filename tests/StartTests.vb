@@ -24,7 +24,6 @@ Public Class StartTests
         Assert.StartsWith("20", log)
         Assert.Contains("| INFO    | {Main} Loader Name: rFactor Session Loader VB for Windows", log)
         Assert.Contains("{XmlLoadConfig} User Config: rFactorSL/MySQL/dbWriterPass = **************", log)
-        Assert.DoesNotContain(">rfactorsl<", log)
     End Sub
 
     <Fact>

@@ -44,7 +44,7 @@ Public Class StartTests
         Dim opened As String = Path.Combine(bin, "opened")
         Directory.CreateDirectory(bin)
         File.WriteAllText(Path.Combine(bin, "xdg-open"), "#!/bin/sh" & vbLf & "printf %s ""$1"" > """ & opened & """" & vbLf)
-        Process.Start("chmod", "+x " & Path.Combine(bin, "xdg-open")).WaitForExit()
+        Run("chmod +x " & Path.Combine(bin, "xdg-open"))
         Dim oldPath As String = Environment.GetEnvironmentVariable("PATH")
         Environment.SetEnvironmentVariable("PATH", bin & ":" & oldPath)
         Try

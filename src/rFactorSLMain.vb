@@ -251,12 +251,12 @@ Public Class rFactorSLMain
                         SqlSessionUpdate(SqlConn)
 
                         ' new session?
-                        If CStr2Int(Session("SessionState")) < 5 And SqlStartTime <> "-1" And SqlStartTime <> XmlStartTime Then
+                        If CStr2Int(Session("SessionState")) < 5 And SqlStartTime IsNot Nothing And SqlStartTime <> XmlStartTime Then
                             ' This block runs when the feed is before the green flag and the
                             ' stored start time differs. State below 5 includes -1, which CStr2Int
-                            ' returns for unparseable text. "-1" from SqlSessionGetStartTime means
-                            ' no row or a failed read and is excluded. A NULL column reads as
-                            ' empty text and does count as a change.
+                            ' returns for unparseable text. Nothing from SqlSessionGetStartTime
+                            ' means no row or a failed read and is excluded. A stored "-1" or a
+                            ' NULL column (read as empty text) does count as a change.
                             UtilMonitorAdd(Now & ": " & XmlStartTime & " - " & SectionInfo)
 
                             ' debug info
@@ -889,12 +889,12 @@ Public Class rFactorSLMain
             sTrackName = fileTrackData.Replace(sFileInfo.Extension, "")
             sWayPoints = New List(Of String)
             wpMax = ""
-            ' Minima start at 2147483647 and maxima at 0. A file with no complete waypoint stores
-            ' these start values.
+            ' Minima start at 2147483647 and maxima at -2147483647. A file with no complete waypoint
+            ' stores these start values.
             TrackPosXMin = 2147483647
-            TrackPosXMax = 0
+            TrackPosXMax = -2147483647
             TrackPosYMin = 2147483647
-            TrackPosYMax = 0
+            TrackPosYMax = -2147483647
             TrackPosXMinY = 0
             TrackPosYMinX = 0
 
@@ -1055,6 +1055,7 @@ Public Class rFactorSLMain
 
         Catch ex As Exception
             WriteLogFile("e", "{UtilLoadTrackData} " & ex.Message)
+            If mConn IsNot Nothing Then SqlConnClose(mConn)
             Return False
         End Try
 
@@ -1927,12 +1928,12 @@ Public Class rFactorSLMain
     ' get session start time from sql infos
     Private Function SqlSessionGetStartTime(ByRef SqlConn As MySqlConnection) As String
 
-        ' Returns "-1" when the row is missing or the read fails. A NULL column reads as DBNull,
+        ' Returns Nothing when the row is missing or the read fails. A NULL column reads as DBNull,
         ' whose text is empty.
         Dim SqlCmd As MySqlCommand
         Dim Query As String = "SELECT `SessionStart` FROM `sessioninfos` WHERE `ID` = '1' LIMIT 1"
         Dim SqlRes As Object
-        Dim RetVal As String = "-1"
+        Dim RetVal As String = Nothing
 
         Try
 

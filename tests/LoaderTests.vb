@@ -114,6 +114,13 @@ Public Class LoaderTests
                 Assert.Equal({"Anna Berg|0", "Ben Cole|0"}, Rows("SELECT DriverName, LapNo FROM hotlaps ORDER BY DriverName"))
                 Assert.True(CInt(Rows("SELECT MIN(ID) FROM slots")(0)) > lastSlot)
                 Assert.Equal(3, Rows("SELECT * FROM slots").Count)
+                ' A start of -1 between sessions is stored, and the next session start still clears it.
+                Execute("INSERT INTO racelaps (SlotID, DriverName, LapNo) VALUES (0, 'Anna Berg', 1)")
+                SetFeed("SessionInfo/SessionStart=-1")
+                Cycle(form)
+                SetFeed("SessionInfo/SessionStart=2026-12-16-11-30-00")
+                Cycle(form)
+                Assert.Empty(Rows("SELECT * FROM racelaps"))
             End Sub)
         Assert.Contains("{Worker} Session change detected.", LogText())
     End Sub

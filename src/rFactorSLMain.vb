@@ -62,13 +62,13 @@ Public Class rFactorSLMain
 
         ' /###/ Main Setup/Start (on form load)
 
-        Dim GameInfo As String
+        Dim OSVersionText As String
         Dim ParamArr() As String
         Dim ParamIdx As Integer
         Dim ParamVal As String
 
         ' version info
-        GameInfo = Environment.OSVersion.ToString
+        OSVersionText = Environment.OSVersion.ToString
 
         ' some set up magic on launch ...
         DSC = Path.DirectorySeparatorChar  ' setting DSC
@@ -89,7 +89,7 @@ Public Class rFactorSLMain
         ' create log file header
         WriteLogFile("i", "{Main} Loader Name: " & APP_NAME)
         WriteLogFile("i", "{Main} Loader Version: " & APP_VERSION & " beta")
-        WriteLogFile("i", "{Main} OS Version: " & GameInfo)
+        WriteLogFile("i", "{Main} OS Version: " & OSVersionText)
         WriteLogFile("i", "{Main} Loading configuration from (" & CurrentPath & DSC & APP_CONFIG_FILE & ") ...")
 
         ' get config data - XML
@@ -152,9 +152,9 @@ Public Class rFactorSLMain
         Dim TimeDiff As TimeSpan
         Dim DoubleSeizure As Boolean = False
         ' Place numbers for double-seizure slots start at 201 and count up within one cycle.
-        Dim XCounter As Integer = 201
+        Dim DoubleSeizurePlace As Integer = 201
         Dim SqlConn As New MySqlConnection
-        Dim SqlLapNo As Integer
+        Dim XmlLapNo As Integer
         Dim SqlHotlapStatus As String
         Dim SqlSlotsAll As New Dictionary(Of String, String)
         Dim NewRaceFlag As Boolean = False
@@ -167,7 +167,7 @@ Public Class rFactorSLMain
         Dim XmlNode As XmlNode
         Dim ServerState As String
         Dim XmlStartTime As String
-        Dim SectionInfo As String
+        Dim SessionName As String
         Dim SqlStartTime As String
         Dim SlotID As String
         Dim DriverName As String
@@ -218,11 +218,11 @@ Public Class rFactorSLMain
                     XmlWriteGridInfo(XmlDoc)
 
                     ' set SessionID name
-                    SectionInfo = UtilSetSessionName(Session("GameID"), Session("SessionID"))
+                    SessionName = UtilSetSessionName(Session("GameID"), Session("SessionID"))
                     Me.UtilLabelWriteText(Me.labelGameVersionValue, ": " & Session("GameVersion"))
                     Me.UtilLabelWriteText(Me.labelPluginVersionValue, ": " & Session("PluginVersion"))
                     Me.UtilLabelWriteText(Me.labelTrackNameValue, ": " & Session("TrackName"))
-                    Me.UtilLabelWriteText(Me.labelSessionInfoValue, ": " & SectionInfo & _
+                    Me.UtilLabelWriteText(Me.labelSessionInfoValue, ": " & SessionName & _
                         " (" & UtilSetSessionState(Session("SessionState")) & ")")
                     Me.UtilLabelWriteText(Me.labelSessionStatusValue, ": " & _
                         UtilSetSessionStatus( _
@@ -234,7 +234,7 @@ Public Class rFactorSLMain
 
                     ' preparing/setting - history log
                     HistoryLogFile = APP_LOG_FOLDER & DSC & XmlStartTime & "-" & _
-                        Replace(SectionInfo, " ", "-") & ".log"
+                        Replace(SessionName, " ", "-") & ".log"
 
                     ' sqlWriter
                     ' "xml status data -> sql database"
@@ -257,7 +257,7 @@ Public Class rFactorSLMain
                             ' returns for unparseable text. Nothing from SqlSessionGetStartTime
                             ' means no row or a failed read and is excluded. A stored "-1" or a
                             ' NULL column (read as empty text) does count as a change.
-                            UtilMonitorAdd(Now & ": " & XmlStartTime & " - " & SectionInfo)
+                            UtilMonitorAdd(Now & ": " & XmlStartTime & " - " & SessionName)
 
                             ' debug info
                             WriteLogFile("i", "{Worker} Session change detected.")
@@ -353,9 +353,9 @@ Public Class rFactorSLMain
                                 ' FinishStatus 3 and a Place counted up from 201 within this cycle
                                 ' (201, 202, ...). Its laps and hotlaps are skipped below.
                                 SlotData("Laps") = "0"
-                                SlotData("Place") = XCounter.ToString
+                                SlotData("Place") = DoubleSeizurePlace.ToString
                                 SlotData("FinishStatus") = "3"
-                                XCounter = XCounter + 1
+                                DoubleSeizurePlace = DoubleSeizurePlace + 1
 
                             End If ' double driver seizure check
 
@@ -367,7 +367,7 @@ Public Class rFactorSLMain
                                 SqlSlotsInsert(SqlConn, SlotData)
 
                                 ' slot drivernames get changed
-                                If Not SectionInfo.Contains("Race") Then
+                                If Not SessionName.Contains("Race") Then
                                     ' Contains is case-sensitive and matches "Race" as well as
                                     ' "Race 1" to "Race 4". In any other session, a slot ID not
                                     ' present last cycle sets NewRaceFlag.
@@ -381,7 +381,7 @@ Public Class rFactorSLMain
                             Else
 
                                 ' sqlRacelaps / sqlXLaps
-                                SqlLapNo = CStr2Int(SlotData("Laps"))
+                                XmlLapNo = CStr2Int(SlotData("Laps"))
                                 ' LastS2 comes from UtilCalcSectorTime, so this test requires
                                 ' LastS1, the split LastS2 and LastLap to be positive, i.e. a
                                 ' completed lap with sector data.
@@ -391,7 +391,7 @@ Public Class rFactorSLMain
                                     ' each lap once. SqlLapsGetLapNo returns 0 for no rows and -1
                                     ' on a query error, and in both cases any positive lap number
                                     ' passes.
-                                    If SqlLapNo > SqlLapsGetLapNo(SqlConn, SlotData("SlotID"), SlotData("DriverName")) Then
+                                    If XmlLapNo > SqlLapsGetLapNo(SqlConn, SlotData("SlotID"), SlotData("DriverName")) Then
                                         ' table is racelaps in race sessions...
                                         ' ...otherwise xlaps
                                         SqlLapsInsert(SqlConn, LapsTable, SlotData)
@@ -1069,7 +1069,7 @@ Public Class rFactorSLMain
     Private Function UtilSetSessionStatus(ByVal SessionTime As String, ByVal SessionEnd As String, ByVal CompletedLaps As String, ByVal MaxLaps As String) As String
 
         Dim ClockTotal As String = "00:00:00"
-        Dim Flc As String = ""
+        Dim LapCountText As String = ""
         Dim TotalSeconds As Double
         Dim TotalHours As String
         Dim TotalMinutes As String
@@ -1082,7 +1082,7 @@ Public Class rFactorSLMain
             If CStr2Int(MaxLaps) < Integer.MaxValue Then  ' 2147483647
                 ' A MaxLaps of 2147483647 hides the lap part. Unparseable MaxLaps becomes -1 and
                 ' is shown.
-                Flc = " (" & CompletedLaps & "/" & MaxLaps & " Laps)"
+                LapCountText = " (" & CompletedLaps & "/" & MaxLaps & " Laps)"
             End If
 
             If TotalSeconds > 0 Then
@@ -1094,7 +1094,7 @@ Public Class rFactorSLMain
                 ClockTotal = TotalHours & ":" & TotalMinutes & ":" & TotalSecs
             End If
 
-            UtilSetSessionStatus = ClockTotal & Flc
+            UtilSetSessionStatus = ClockTotal & LapCountText
             Return UtilSetSessionStatus
 
         Catch ex As Exception
@@ -1688,18 +1688,18 @@ Public Class rFactorSLMain
 
         Try
 
-            Dim DriverNamex As String = SlotData("DriverName")
+            Dim DriverName As String = SlotData("DriverName")
             Dim SectorS1 As String = SlotData("BestS1")
             Dim SectorS2 As String = SlotData("BestS2")
             Dim SectorS3 As String = SlotData("BestS3")
             Dim LapTime As String = SlotData("BestLap")
 
             ' use cached sector times of the best lap, if available
-            If LapCache.ContainsKey(DriverNamex & LapTime) Then
+            If LapCache.ContainsKey(DriverName & LapTime) Then
                 ' The feed's BestS1 to BestS3 are replaced by the cached splits of the lap whose
                 ' key matches driver name and best-lap text exactly. Without a match the feed
                 ' values are used.
-                Dim CachedLap As XLap = LapCache(DriverNamex & LapTime)
+                Dim CachedLap As XLap = LapCache(DriverName & LapTime)
                 SectorS1 = CachedLap.S1
                 SectorS2 = CachedLap.S2
                 SectorS3 = CachedLap.S3
@@ -1759,16 +1759,16 @@ Public Class rFactorSLMain
 
         Try
 
-            Dim DriverNamex As String = SlotData("DriverName")
+            Dim DriverName As String = SlotData("DriverName")
             Dim SectorS1 As String = SlotData("BestS1")
             Dim SectorS2 As String = SlotData("BestS2")
             Dim SectorS3 As String = SlotData("BestS3")
             Dim LapTime As String = SlotData("BestLap")
 
             ' use cached sector times of the best lap, if available
-            If LapCache.ContainsKey(DriverNamex & LapTime) Then
+            If LapCache.ContainsKey(DriverName & LapTime) Then
                 ' Same cache lookup as in SqlHotlapsInsert.
-                Dim CachedLap As XLap = LapCache(DriverNamex & LapTime)
+                Dim CachedLap As XLap = LapCache(DriverName & LapTime)
                 SectorS1 = CachedLap.S1
                 SectorS2 = CachedLap.S2
                 SectorS3 = CachedLap.S3

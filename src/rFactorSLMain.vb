@@ -448,7 +448,7 @@ Public Class rFactorSLMain
                         Else
                             ' With no slots in the feed, 105 selects the "SlotID < 105" form of
                             ' SqlSlotsDelete, which removes every slot below 105.
-                            SqlSlotsDelete(SqlConn, CStr(105))
+                            SqlSlotsDelete(SqlConn, "105")
                         End If ' delete unused slots
 
 
@@ -735,7 +735,7 @@ Public Class rFactorSLMain
         Dim Laps As Integer = 0
         ' Start value above any real lap time. Non-positive best laps are skipped, so the Top
         ' values keep their defaults until some slot has a best lap.
-        Dim CurBestLap As Double = 2147483647
+        Dim CurBestLap As Double = Integer.MaxValue
         Dim XmlFile As String = ""
         Dim XmlOut As String = ""
         Dim EncOut As Encoding
@@ -889,12 +889,12 @@ Public Class rFactorSLMain
             sTrackName = fileTrackData.Replace(sFileInfo.Extension, "")
             sWayPoints = New List(Of String)
             wpMax = ""
-            ' Minima start at 2147483647 and maxima at -2147483647. A file with no complete waypoint
-            ' stores these start values.
-            TrackPosXMin = 2147483647
-            TrackPosXMax = -2147483647
-            TrackPosYMin = 2147483647
-            TrackPosYMax = -2147483647
+            ' Minima start at Integer.MaxValue and maxima at its negative. A file with no complete
+            ' waypoint stores these start values.
+            TrackPosXMin = Integer.MaxValue
+            TrackPosXMax = -Integer.MaxValue
+            TrackPosYMin = Integer.MaxValue
+            TrackPosYMax = -Integer.MaxValue
             TrackPosXMinY = 0
             TrackPosYMinX = 0
 

@@ -15,7 +15,7 @@ End Structure
 Public Class rFactorSLTrackData
 
     Private Sub rFactorSLTrackData_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.Text = "rFactor Session Loader (2.120 beta) - Manage Track Data"
+        Me.Text = "rFactor Session Loader (" & rFactorSLMain.APP_VERSION & " beta) - Manage Track Data"
         ' Loading track data is refused while the main background worker runs.
         If (rFactorSLMain.bgWorkerMain.IsBusy) = True Then
             MessageBox.Show("Please stop the rFactor Session Loader before managing track data!", "Manage Track Data ...", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)

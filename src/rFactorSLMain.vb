@@ -858,7 +858,7 @@ Public Class rFactorSLMain
         Dim sFileInfo As FileInfo
         Dim sTrackName As String
         Dim sWayPoints As List(Of String)
-        Dim mConn As MySqlConnection
+        Dim mConn As MySqlConnection = Nothing
         Dim TrackPosXMin As Double
         Dim TrackPosXMax As Double
         Dim TrackPosYMin As Double
